@@ -1,5 +1,3 @@
-Imports DataDynamics.ActiveReports
-
 ' 設定はモジュールの共有値なので、帳票のテストは一つのクラスで順に実行する。
 Public Class rptYA0401Tests
 
