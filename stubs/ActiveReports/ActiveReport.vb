@@ -13,6 +13,7 @@ Public Class ActiveReport
     Private mobjPage As Page
     Private mblnBreakPending As Boolean
     Private mobjGroups As List(Of GroupHeader)
+    Private mobjFooters As List(Of GroupFooter)
     Private mintOpen As Integer
     Private ReadOnly mobjStart As New Dictionary(Of String, Integer)
     Private ReadOnly mobjSums As New Dictionary(Of TextBox, Decimal)
@@ -50,7 +51,7 @@ Public Class ActiveReport
     Public Sub Run()
         mobjGroups = Me.Sections.OfType(Of GroupHeader)().ToList()
         ' A footer pairs with its header by nesting: the last footer closes the first group.
-        Dim objFooters = Me.Sections.OfType(Of GroupFooter)().Reverse().ToList()
+        mobjFooters = Me.Sections.OfType(Of GroupFooter)().Reverse().ToList()
         For Each objColumn As DataColumn In Me.DataSource.Columns
             Me.Fields.Add(objColumn.ColumnName)
         Next
@@ -73,14 +74,14 @@ Public Class ActiveReport
                 Loop
             End If
             objKeys = objNewKeys
-            CloseGroups(objFooters, intBreak)
+            CloseGroups(intBreak)
             For intLevel = intBreak To mobjGroups.Count - 1
                 PrintSection(mobjGroups(intLevel))
                 mintOpen = intLevel + 1
             Next
             PrintSection(Me.Sections("Detail"))
         Next
-        CloseGroups(objFooters, 0)
+        CloseGroups(0)
         PrintSection(Me.Sections("ReportFooter"))
         PrintSection(Me.Sections("PageFooter"), True)
         RunDeferred("")
@@ -88,9 +89,9 @@ Public Class ActiveReport
 
     ' Prints the footers of the open groups from the innermost down to intLevel, each followed by
     ' the sections of its group that waited for its page total.
-    Private Sub CloseGroups(ByVal objFooters As List(Of GroupFooter), ByVal intLevel As Integer)
+    Private Sub CloseGroups(ByVal intLevel As Integer)
         For intIndex = mintOpen - 1 To intLevel Step -1
-            PrintSection(objFooters(intIndex))
+            PrintSection(mobjFooters(intIndex))
             RunDeferred(mobjGroups(intIndex).Name)
             mintOpen = intIndex
         Next
@@ -144,7 +145,7 @@ Public Class ActiveReport
         Dim objPrinted As New PrintedSection With {.Name = objSection.Name}
         mobjPage.Add(objPrinted)
         ' A page total is known only when its group (or the report) ends: the section waits.
-        Dim objTotal = objBoxes.FirstOrDefault(Function(b) b.SummaryType = SummaryType.PageCount AndAlso b.SummaryRunning = SummaryRunning.None)
+        Dim objTotal = objBoxes.FirstOrDefault(AddressOf IsPageTotal)
         If objTotal Is Nothing Then
             objSection.Print(objPrinted)
         Else
@@ -153,13 +154,17 @@ Public Class ActiveReport
         If objSection.NewPage = NewPage.After Then mblnBreakPending = True
     End Sub
 
+    Private Shared Function IsPageTotal(ByVal objBox As TextBox) As Boolean
+        Return objBox.SummaryType = SummaryType.PageCount AndAlso objBox.SummaryRunning = SummaryRunning.None
+    End Function
+
     ' Prints the waiting copies of strGroup's sections ("" for the report) in order, each with its
     ' own texts and the page total.
     Private Sub RunDeferred(ByVal strGroup As String)
         Dim intTotal = Me.Document.Pages.Count - If(strGroup = "", 0, mobjStart(strGroup) - 1)
         For Each objItem In mobjDeferred.Where(Function(d) d.Group = strGroup).ToList()
             For Each objPair In objItem.Texts
-                objPair.Key.Text = If(objPair.Key.SummaryType = SummaryType.PageCount AndAlso objPair.Key.SummaryRunning = SummaryRunning.None, CStr(intTotal), objPair.Value)
+                objPair.Key.Text = If(IsPageTotal(objPair.Key), CStr(intTotal), objPair.Value)
             Next
             objItem.Section.Print(objItem.Printed)
             mobjDeferred.Remove(objItem)
