@@ -107,9 +107,9 @@ Public Class rptYA0401
     End Sub
 
     Private Sub GroupHeader4_AfterPrint(ByVal sender As Object, ByVal e As System.EventArgs) Handles GroupHeader4.AfterPrint
-        ' Both counters restart after the slip header, so each slip numbers its rows from 1.
+        ' The page's line count restarts after the slip header. The row number restarts at the
+        ' slip's footer instead, as this header repeats on each page of the slip.
         mintLineCnt = 0
-        mintLineGyo = 0
     End Sub
 
     Private Sub GroupHeader4_BeforePrint(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GroupHeader4.BeforePrint
@@ -133,6 +133,8 @@ Public Class rptYA0401
     End Sub
 
     Private Sub GroupFooter4_BeforePrint(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GroupFooter4.BeforePrint
+        ' The next slip numbers its rows from 1.
+        mintLineGyo = 0
         ' The totals are taken from the footer sum boxes and printed negated.
         txtTKOSU.Text = Format(CDec(Me.txtSumKOSU.Text) * -1, "#,###,###,##0")
         txtTDKEI.Text = Format(CDec(Me.txtSumDKEI.Text) * -1, "#,###,###,##0")
